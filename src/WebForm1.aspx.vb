@@ -45,8 +45,6 @@ Public Class WebForm1
             litError.Text = "<p>An Internet error occurred while uploading the file.</p>"
         Catch generalError As Exception
             litError.Text = "<p>The following error occurred:</p>" & generalError.Message & "<br>"
-        Finally
-            filUpload.Value = ""
         End Try
     End Sub
 
