@@ -20,7 +20,7 @@ Public Class PageNotFound
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Put user code to initialize the page here
-        lblError.Text = Server.GetLastError.Message
+        lblError.Text = Server.GetLastError?.Message
     End Sub
 
 End Class

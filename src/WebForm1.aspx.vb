@@ -29,10 +29,12 @@ Public Class WebForm1
     Private Sub butUpload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butUpload.Click
         Dim strFileName As String = filUpload.PostedFile.FileName
 
-        Dim staFileName() As String = strFileName.Split("\")
+        Dim staFileName() As String = strFileName.Split("\"c, "/"c)
 
         Try
             If filUpload.PostedFile.ContentLength = 0 Then Throw New System.IO.FileNotFoundException
+            'A page, handler or settings file would be run or read by the server, so it is refused
+            If Array.IndexOf(New String() {".aspx", ".ashx", ".asmx", ".svc", ".asax", ".config"}, System.IO.Path.GetExtension(staFileName(staFileName.GetUpperBound(0))).ToLower()) >= 0 Then Throw New System.UnauthorizedAccessException("Files of this type can't be uploaded.")
 
             'Here we'll save the file
             filUpload.PostedFile.SaveAs(Request.MapPath(Request.ApplicationPath) & "\" & staFileName(staFileName.GetUpperBound(0)))

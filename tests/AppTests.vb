@@ -58,7 +58,7 @@ Public Class AppTests
 
     <Fact>
     Public Sub UploadSavesTheFileAndListsItsName()
-        Dim saved = {Path.Combine(StartedApp.Root, "src", "upload-one.txt"), Path.Combine(StartedApp.Root, "src", "upload-two.txt")}
+        Dim saved = {Path.Combine(StartedApp.Root, "src", "upload-one.txt"), Path.Combine(StartedApp.Root, "src", "upload-two.txt"), Path.Combine(StartedApp.Root, "src", "upload-three.txt")}
         Try
             Dim page = Body(Upload(Browser.GetStringAsync("WebForm1.aspx").Result, "upload-one.txt", Text.Encoding.ASCII.GetBytes("first file")))
             Assert.Equal("first file", File.ReadAllText(saved(0)))
@@ -66,6 +66,9 @@ Public Class AppTests
             page = Body(Upload(page, "upload-two.txt", Text.Encoding.ASCII.GetBytes("second")))
             Assert.Contains("value=""upload-one.txt""", page)
             Assert.Contains("value=""upload-two.txt""", page)
+            page = Body(Upload(page, "folder/upload-three.txt", Text.Encoding.ASCII.GetBytes("third")))
+            Assert.Equal("third", File.ReadAllText(saved(2)))
+            Assert.Contains("value=""upload-three.txt""", page)
         Finally
             Array.ForEach(saved, Sub(name) File.Delete(name))
         End Try
@@ -76,6 +79,17 @@ Public Class AppTests
         Dim response = Upload(Browser.GetStringAsync("WebForm1.aspx").Result, "", {})
         Assert.Equal(HttpStatusCode.OK, response.StatusCode)
         Assert.Contains("<p>The file does not exist.</p>", Body(response))
+    End Sub
+
+    <Fact>
+    Public Sub UploadOfAPageIsRefused()
+        Dim saved = Path.Combine(StartedApp.Root, "src", "upload.aspx")
+        Try
+            Assert.Contains("Files of this type can't be uploaded.", Body(Upload(Browser.GetStringAsync("WebForm1.aspx").Result, "upload.aspx", Text.Encoding.ASCII.GetBytes("page"))))
+            Assert.False(File.Exists(saved))
+        Finally
+            File.Delete(saved)
+        End Try
     End Sub
 
     <Theory>
@@ -94,6 +108,15 @@ Public Class AppTests
         Dim response = Browser.GetAsync("Missing.aspx").Result
         Assert.Equal(HttpStatusCode.NotFound, response.StatusCode)
         Assert.Matches("<h1>Page not found</h1>\s*<p><span id=""lblError"">[^<]*/Missing.aspx", Body(response))
+    End Sub
+
+    <Theory>
+    <InlineData("ErrorDisplay.aspx", "Server error")>
+    <InlineData("PageNotFound.aspx", "Page not found")>
+    Public Sub ErrorPageOpenedWithNoErrorShowsItself(page As String, title As String)
+        Dim response = Browser.GetAsync(page).Result
+        Assert.Equal(HttpStatusCode.OK, response.StatusCode)
+        Assert.Contains("<h1>" & title & "</h1>", Body(response))
     End Sub
 
     <Fact>
