@@ -49,11 +49,15 @@ Public Class AppTests
         Return response.Content.ReadAsStringAsync().Result
     End Function
 
-    <Fact>
-    Public Sub ServesAPageOfTheApp()
-        Dim response = Browser.GetAsync("WebForm1.aspx").Result
+    ' The app's page, and the error pages opened with no error behind them, answer as themselves.
+    <Theory>
+    <InlineData("WebForm1.aspx", "enctype=""multipart/form-data""")>
+    <InlineData("ErrorDisplay.aspx", "<h1>Server error</h1>")>
+    <InlineData("PageNotFound.aspx", "<h1>Page not found</h1>")>
+    Public Sub ServesAPageOfTheApp(page As String, text As String)
+        Dim response = Browser.GetAsync(page).Result
         Assert.Equal(HttpStatusCode.OK, response.StatusCode)
-        Assert.Contains("enctype=""multipart/form-data""", Body(response))
+        Assert.Contains(text, Body(response))
     End Sub
 
     <Fact>
@@ -108,15 +112,6 @@ Public Class AppTests
         Dim response = Browser.GetAsync("Missing.aspx").Result
         Assert.Equal(HttpStatusCode.NotFound, response.StatusCode)
         Assert.Matches("<h1>Page not found</h1>\s*<p><span id=""lblError"">[^<]*/Missing.aspx", Body(response))
-    End Sub
-
-    <Theory>
-    <InlineData("ErrorDisplay.aspx", "Server error")>
-    <InlineData("PageNotFound.aspx", "Page not found")>
-    Public Sub ErrorPageOpenedWithNoErrorShowsItself(page As String, title As String)
-        Dim response = Browser.GetAsync(page).Result
-        Assert.Equal(HttpStatusCode.OK, response.StatusCode)
-        Assert.Contains("<h1>" & title & "</h1>", Body(response))
     End Sub
 
     <Fact>
