@@ -47,7 +47,7 @@ Public Class [Global]
 
     Sub Application_Error(ByVal sender As Object, ByVal e As EventArgs)
         ' Fires when an error occurs
-        Dim blnServerError As Object = (Server.GetLastError Is Context.Error)
+        Dim blnServerError As Boolean = (Server.GetLastError Is Context.Error)
     End Sub
 
     Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
@@ -61,7 +61,7 @@ Public Class [Global]
     End Sub
 
     Private Sub Global_Error(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Error
-        Dim blnServerError As Object = (Server.GetLastError Is Context.Error)
+        Dim blnServerError As Boolean = (Server.GetLastError Is Context.Error)
     End Sub
 
 End Class
